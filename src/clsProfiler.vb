@@ -14,6 +14,14 @@ Public Class clsProfiler
   Private Const ExportCommands As String = "!f{down 6}{enter}"
   Private Shared WithEvents m_bgw As BackgroundWorker
   Private Shared Edit As Boolean = False
+  ''' <summary>
+  ''' Keystrokes sent after Ctrl+E once the edit window is active; empty sends none.
+  ''' </summary>
+  Private Shared EditKeys As String = String.Empty
+  ''' <summary>
+  ''' The profile last opened for editing, so that its edit window can be looked for.
+  ''' </summary>
+  Public Shared LastOpenedProfile As clsProfile
 
   Public Shared Shadows Function BringWindowToFront() As Boolean
     Dim res As Boolean = False
@@ -161,6 +169,11 @@ Public Class clsProfiler
         AutoIt.AutoItX.Sleep(300)
         AutoIt.AutoItX.Send("^e", 0)
         Edit = False
+        If EditKeys <> String.Empty Then
+          AutoIt.AutoItX.WinWaitActive("[CLASS:TfrmDVDEdit]", "", 5)
+          AutoIt.AutoItX.Send(EditKeys, 0)
+          EditKeys = String.Empty
+        End If
       End If
     Catch ex As Exception
       clsError.ShowError(ex)
@@ -172,6 +185,29 @@ Public Class clsProfiler
     ' Set after SelectProfile returns. When called from the UI thread, the completion handler runs
     ' later on that thread and already sees True.
     Edit = True
+  End Sub
+
+  Friend Shared Sub SelectProfile(Profile As clsProfile)
+    SelectProfile(Profile.ID)
+  End Sub
+
+  ''' <summary>
+  ''' Selects the profile and, when clsSettings.EditProfile is set, opens it for editing and sends
+  ''' Command's keystrokes after Ctrl+E.
+  ''' </summary>
+  Friend Shared Sub SelectProfile(Profile As clsProfile, Command As String)
+    If Not clsSettings.EditProfile Then
+      SelectProfile(Profile.ID)
+      Exit Sub
+    End If
+    LastOpenedProfile = Profile
+    If clsSettings.UseHttpJolie Then
+      clsJolie.SelectProfile(Profile.ID)
+      clsJolie.EditProfile()
+    Else
+      EditKeys = If(Command, String.Empty)
+      EditProfile(Profile.ID)
+    End If
   End Sub
 
 End Class

@@ -12,13 +12,43 @@ Public Class clsSettings
   Private Const cUseSummary As String = "UseSummary"
   Private Const cWsTop As String = "WsTop"
   Private Const cWsLeft As String = "WsLeft"
+  Private Const cSearchImdb As String = "SearchImdb"
+  Private Const cEditProfile As String = "EditProfile"
+  Private Const cEditCommands As String = "EditCommands"
+  Private Const cUseExclusionTag As String = "UseExclusionTag"
+  Private Const cExclusionTag As String = "ExclusionTag"
+  Private Const cDefaultShowSummary As String = "DefaultShowSummary"
+  Private Const cCopyTitle As String = "CopyTitle"
+  Private Const cExclusion As String = "Exclusion"
+  Private Const cShortCut As String = "ShortCut"
+  ''' <summary>
+  ''' The path of the key that RegKey opens; winTags keeps its window position below it.
+  ''' </summary>
+  Public Shared ReadOnly cRegKey As String = $"Software\Solnovia Ixvaza\{My.Application.Info.ProductName}"
   ''' <summary>
   ''' CreateSubKey opens the key if it exists and creates it otherwise, so Load also works on first
   ''' run.
   ''' </summary>
   Private Shared RegKey As RegistryKey = _
-    Registry.CurrentUser.CreateSubKey( _
-      $"Software\Solnovia Ixvaza\{My.Application.Info.ProductName}")
+    Registry.CurrentUser.CreateSubKey(cRegKey)
+
+  Public Enum eCopyTitle
+    None = 0
+    Title
+    OriginalTitle
+  End Enum
+  ''' <summary>
+  ''' One value for each tab of the main window, in tab order.
+  ''' </summary>
+  Public Enum eExclusions
+    Overview = 0
+    Cast
+    Crew
+    Genres
+    Studios
+    MediaCompanies
+  End Enum
+  Public Const MaxExclusion As Integer = 5
 
   Public Shared ExportFolder As String
   Public Shared IpAddress As String
@@ -31,6 +61,35 @@ Public Class clsSettings
   ''' </summary>
   Public Shared wsTop As Double = -1
   Public Shared wsLeft As Double = -1
+  Public Shared CopyTitle As eCopyTitle
+  Public Shared SearchImdb As Boolean
+  Public Shared EditProfile As Boolean
+  Public Shared EditCommands As String
+  Public Shared UseExclusionTag As Boolean
+  Public Shared ExclusionTag As String
+  Public Shared DefaultShowSummary As Boolean
+  Private Shared Exclusions(MaxExclusion) As Boolean
+  Private Shared ShortCuts(MaxExclusion) As String
+
+  Public Shared Function GetExclusion(Exclusion As eExclusions) As Boolean
+    Return Exclusions(Exclusion)
+  End Function
+
+  Public Shared Sub SetExclusion(Exclusion As eExclusions, Value As Boolean)
+    Exclusions(Exclusion) = Value
+  End Sub
+
+  ''' <summary>
+  ''' The keystrokes sent after Ctrl+E for a profile of that tab.
+  ''' </summary>
+  Public Shared Function GetShortCut(Exclusion As eExclusions) As String
+    Return ShortCuts(Exclusion)
+  End Function
+
+  Public Shared Sub SetShortCut(Exclusion As eExclusions, Value As String)
+    ShortCuts(Exclusion) = Value
+  End Sub
+
   Private Shared Function GetIpAddress() As String
     Dim sret As String = String.Empty
     Try
@@ -67,6 +126,17 @@ Public Class clsSettings
       UseSummary = CBool(RegKey.GetValue(cUseSummary, "True"))
       wsTop = CDbl(RegKey.GetValue(cWsTop, -1))
       wsLeft = CDbl(RegKey.GetValue(cWsLeft, -1))
+      SearchImdb = CBool(RegKey.GetValue(cSearchImdb, "False"))
+      EditProfile = CBool(RegKey.GetValue(cEditProfile, "False"))
+      EditCommands = CStr(RegKey.GetValue(cEditCommands, String.Empty))
+      UseExclusionTag = CBool(RegKey.GetValue(cUseExclusionTag, "False"))
+      ExclusionTag = CStr(RegKey.GetValue(cExclusionTag, String.Empty))
+      DefaultShowSummary = CBool(RegKey.GetValue(cDefaultShowSummary, "False"))
+      CopyTitle = CType(RegKey.GetValue(cCopyTitle, 0), eCopyTitle)
+      For n As eExclusions = 0 To MaxExclusion
+        Exclusions(n) = CBool(RegKey.GetValue($"{cExclusion}{n}", "False"))
+        ShortCuts(n) = CStr(RegKey.GetValue($"{cShortCut}{n}", String.Empty))
+      Next
     Catch ex As Exception
       ' A failed conversion stops the load, and the fields after it keep their earlier values.
       clsError.ShowError(ex)
@@ -86,6 +156,17 @@ Public Class clsSettings
       RegKey.SetValue(cUseSummary, UseSummary.ToString, RegistryValueKind.String)
       RegKey.SetValue(cWsTop, wsTop, RegistryValueKind.DWord)
       RegKey.SetValue(cWsLeft, wsLeft, RegistryValueKind.DWord)
+      RegKey.SetValue(cSearchImdb, SearchImdb.ToString, RegistryValueKind.String)
+      RegKey.SetValue(cEditProfile, EditProfile.ToString, RegistryValueKind.String)
+      RegKey.SetValue(cEditCommands, EditCommands, RegistryValueKind.String)
+      RegKey.SetValue(cUseExclusionTag, UseExclusionTag.ToString, RegistryValueKind.String)
+      RegKey.SetValue(cExclusionTag, ExclusionTag, RegistryValueKind.String)
+      RegKey.SetValue(cDefaultShowSummary, DefaultShowSummary.ToString, RegistryValueKind.String)
+      RegKey.SetValue(cCopyTitle, CopyTitle, RegistryValueKind.DWord)
+      For n As eExclusions = 0 To MaxExclusion
+        RegKey.SetValue($"{cExclusion}{n}", Exclusions(n).ToString, RegistryValueKind.String)
+        RegKey.SetValue($"{cShortCut}{n}", ShortCuts(n), RegistryValueKind.String)
+      Next
     Catch ex As Exception
       clsError.ShowError(ex)
     End Try

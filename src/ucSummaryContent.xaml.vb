@@ -56,7 +56,7 @@ Partial Public Class ucSummaryContent
             ' is used directly.
             If clsSettings.SearchImdb Then
                 OpenIMdb()
-            ElseIf clsSettings.HTTPJolieAvailable Then
+            ElseIf clsSettings.UseHttpJolie Then
                 clsJolie.SelectProfile(clicked.Profile.ID)
                 If clsSettings.EditProfile = True Then
                     ' Remembered so the next double-click can check for its edit window.
@@ -79,7 +79,7 @@ Partial Public Class ucSummaryContent
             End If
 
             'Show checklist if that option is selected
-            If clsSettings.ShowSummaryChecklist = True Then
+            If clsSettings.UseSummary = True Then
                 Dim Win As New winTags
                 ' The text is split on commas only, so any spaces after the commas stay in the
                 ' tags.

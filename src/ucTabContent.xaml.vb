@@ -54,7 +54,7 @@ Public Class ucTabContent
                     If clsSettings.SearchImdb = True Then
                         OpenIMdb()
                     Else
-                        If clsSettings.HTTPJolieAvailable = True Then
+                        If clsSettings.UseHttpJolie = True Then
                             clsJolie.SelectProfile(data.Profile.ID)
                             If clsSettings.EditProfile = True Then
                                 clsProfiler.LastOpenedProfile = data.Profile

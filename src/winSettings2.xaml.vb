@@ -39,7 +39,7 @@ Public Class winSettings2
             For ucount As Integer = start To last
                 CType(grdFields.Children(ucount), TextBox).Text = clsSettings.GetShortCut(CType(ucount - start, clsSettings.eExclusions))
             Next
-            chkCheckList.IsChecked = clsSettings.ShowSummaryChecklist
+            chkCheckList.IsChecked = clsSettings.UseSummary
             chkDefaultSummary.IsChecked = clsSettings.DefaultShowSummary
             ' Checking a radio button raises rb_Checked, which fills CopyTitle. A stored value
             ' matching no case leaves the field at the enum's default.
@@ -67,7 +67,7 @@ Public Class winSettings2
             ' With Select chosen, EditProfile and SearchImdb are both saved as false.
             clsSettings.EditProfile = rbEdit.IsChecked.Value
             clsSettings.EditCommands = txtExtra.Text
-            clsSettings.ShowSummaryChecklist = chkCheckList.IsChecked.Value
+            clsSettings.UseSummary = chkCheckList.IsChecked.Value
             clsSettings.DefaultShowSummary = chkDefaultSummary.IsChecked.Value
 			clsSettings.CopyTitle = Me.CopyTitle
 			clsSettings.SearchImdb = rbImdb.IsChecked.Value
@@ -87,7 +87,7 @@ Public Class winSettings2
     Private Sub rbEdit_Checked(sender As Object, e As RoutedEventArgs) Handles rbEdit.Checked
 		Try
 			' The command group is enabled only without HTTP, while unchecking always disables it.
-			If clsSettings.HTTPJolieAvailable = False Then
+			If clsSettings.UseHttpJolie = False Then
 				gbCommands.Foreground = Brushes.Black
 				gbCommands.IsEnabled = True
 				txtExtra.Focus()
