@@ -202,8 +202,7 @@ Public Class clsProfiler
     End If
     LastOpenedProfile = Profile
     If clsSettings.UseHttpJolie Then
-      clsJolie.SelectProfile(Profile.ID)
-      clsJolie.EditProfile()
+      clsJolie.EditProfile(Profile.ID)
     Else
       EditKeys = If(Command, String.Empty)
       EditProfile(Profile.ID)
