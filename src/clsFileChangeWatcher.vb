@@ -16,10 +16,10 @@ Friend Class clsFileChangeWatcher
     Friend Event Changed(FileName As String)
     Friend Event Deleted(FileName As String)
 #End Region
-    Private Sub fsw_Changed(sender As Object, e As FileSystemEventArgs) Handles watcher.Changed
+    Private Sub fsw_Changed(sender As Object, e As FileSystemEventArgs)
         RaiseEvent Changed(m_FileName)
     End Sub
-    Private Sub fsw_Deleted(sender As Object, e As FileSystemEventArgs) Handles watcher.Deleted
+    Private Sub fsw_Deleted(sender As Object, e As FileSystemEventArgs)
         RaiseEvent Deleted(m_FileName)
     End Sub
     Friend Sub New(FileName As String)
@@ -65,6 +65,7 @@ Friend Class clsFileChangeWatcher
                 RemoveHandler .Changed, AddressOf fsw_Changed
                 RemoveHandler .Deleted, AddressOf fsw_Deleted
                 .EnableRaisingEvents = False
+                .Dispose()
             End With
 
             m_IsWatching = False

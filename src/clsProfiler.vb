@@ -77,12 +77,15 @@ Public Class clsProfiler
       AutoIt.AutoItX.Send(ExportCommands, 0)
       'Now wait for the command window to open
       AutoIt.AutoItX.Sleep(10)
-      AutoIt.AutoItX.WinWait(CommandWindowTitle, "", 100)
+      If AutoIt.AutoItX.WinWait(CommandWindowTitle, "", 100) = 0 Then
+        clsError.ShowError("Could not find command window!")
+        Exit Try
+      End If
       'And send a complete command in the form of a path to
       'a commandfile
       AutoIt.AutoItX.Sleep(10)
-      ' With flag 0, a path holding + ^ ! # or braces is not typed literally.
-      AutoIt.AutoItX.Send(CommandFile, 0)
+      ' Flag 1 types the path literally, so + ^ ! # and braces in it are not read as special keys.
+      AutoIt.AutoItX.Send(CommandFile, 1)
       AutoIt.AutoItX.Send(vbNewLine, 0)
       ' The progress window must appear within 5 seconds or the run is reported as failed.
       If AutoIt.AutoItX.WinWait("[Class:TfrmGeneralProgress]", "", 5) = 0 Then

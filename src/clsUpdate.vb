@@ -91,6 +91,8 @@ Public Class clsUpdate
           res = True
         End If
       End While
+      Reader.Close()
+      MyClient.Dispose()
     Catch ex As Exception
       clsError.ShowError(ex)
     End Try

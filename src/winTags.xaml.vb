@@ -22,6 +22,7 @@ Public Class winTags
 
         Dim winTag As RegistryKey
         winTag = winProfilerMissing.OpenSubKey("winTag")
+        winProfilerMissing.Close()
         If winTag Is Nothing Then Exit Sub
 
         With Me
@@ -30,17 +31,20 @@ Public Class winTags
             .Top = CDbl(winTag.GetValue("Top"))
             .Left = CDbl(winTag.GetValue("Left"))
         End With
+        winTag.Close()
     End Sub
 
     Private Sub SaveWindowPos()
         Dim winProfilerMissing As RegistryKey
-        winProfilerMissing = Registry.CurrentUser
+        winProfilerMissing = Registry.CurrentUser.CreateSubKey(clsSettings.cRegKey)
         Dim winTag As RegistryKey
-        winTag = winProfilerMissing.CreateSubKey(clsSettings.cRegKey).CreateSubKey("winTag")
+        winTag = winProfilerMissing.CreateSubKey("winTag")
+        winProfilerMissing.Close()
 
         ' DWord stores an Int32, so the Double position is rounded to whole pixels.
         winTag.SetValue("Top", Me.Top, RegistryValueKind.DWord)
         winTag.SetValue("Left", Me.Left, RegistryValueKind.DWord)
+        winTag.Close()
     End Sub
 
     Private Sub winTags_Closing(sender As Object, e As ComponentModel.CancelEventArgs) Handles Me.Closing
