@@ -107,13 +107,13 @@ Public Class MainWindow
                 If dlg.ShowDialog Then
 
                     ' The menu stays disabled while the data loads and is enabled again in
-                    ' objData_RunWorkedCompleted.
+                    ' objData_RunWorkerCompleted.
                     mnuMain.IsEnabled = False
                     m_objData = New ProData
                     ' A new ProData is created for each load, so the handlers are attached to that
                     ' instance only.
                     AddHandler m_objData.ProgressChanged, AddressOf objData_ProgressChanged
-                    AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkedCompleted
+                    AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkerCompleted
 
                     txtShowProcessing.Text = "Loading the xml file"
                     pbarLoad.Value = 0
@@ -144,7 +144,7 @@ Public Class MainWindow
 
     End Sub
 
-    Private Sub objData_RunWorkedCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
+    Private Sub objData_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
 
         Try
 
@@ -521,7 +521,7 @@ Public Class MainWindow
                 m_Summary.Top = clsSettings.wsTop
             End If
 
-            Dim collMissing As String() = CType(DirectCast(grdMissing.SelectedItem, DataRowView).Row.ItemArray(3), String).Split(CType(",", Char))
+            Dim collMissing As String() = CType(DirectCast(grdMissing.SelectedItem, DataRowView).Row.ItemArray(3), String).Split(","c)
 
             For Each s As String In collMissing
                 ' Trim removes the space that follows each comma in the joined list.
