@@ -14,24 +14,24 @@ Partial Public Class ucSummaryContent
     Public Sub Add(Profile As ProfilerData.clsProfile, Missing As String)
 
         Try
-            Dim cdOje As New clsSummary
-            With cdOje
+            Dim Summary As New clsSummary
+            With Summary
                 .Profile = Profile
                 .ID = Profile.ID
                 .Title = Profile.Title
                 .CollectionNumber = Profile.CollectionNumber
                 .Missing = Missing
             End With
-            collSummary.Add(cdOje)
+            collSummary.Add(Summary)
 
-            txtNumTitles.Text = String.Format(String.Format("{0} titles", collSummary.Count))
+            txtNumTitles.Text = String.Format("{0} titles", collSummary.Count)
 
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
 
     End Sub
-    Private Sub ucTabContent_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub ucSummaryContent_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
             dgData.ItemsSource = collSummary
 

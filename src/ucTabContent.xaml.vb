@@ -27,7 +27,7 @@ Public Class ucTabContent
             data.Profile = Profile
             collData.Add(data)
             ' The count label is rewritten after every single add.
-            txtNumTitles.Text = String.Format($"{collData.Count} titles")
+            txtNumTitles.Text = $"{collData.Count} titles"
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
@@ -92,7 +92,7 @@ Public Class ucTabContent
                 ' Season 2" becomes "Show".
                 If Title.Contains("Season") OrElse Title.Contains("Series") Then
                     If Title.Contains(":") Then
-                        Title = Title.Split(CChar(":"))(0)
+                        Title = Title.Split(":"c)(0)
                     End If
                 End If
                 Process.Start($"http://www.imdb.com/find?q={HttpUtility.UrlEncode(Title)}")
