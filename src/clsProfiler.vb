@@ -23,12 +23,12 @@ Public Class clsProfiler
   ''' </summary>
   Public Shared LastOpenedProfile As clsProfile
 
-  Public Shared Shadows Function BringWindowToFront() As Boolean
+  Public Shared Function BringWindowToFront() As Boolean
     Dim res As Boolean = False
     Try
       Dim hwnd As IntPtr = AutoIt.AutoItX.WinGetHandle("[Class:TfrmMain]", "")
       ' A zero handle means no window of class TfrmMain exists.
-      If hwnd.ToInt64 = 0 Then
+      If hwnd = IntPtr.Zero Then
         Windows.MessageBox.Show("DVD Profiler is not running")
         Exit Try
       End If
@@ -51,7 +51,7 @@ Public Class clsProfiler
     Dim res As Boolean
     Try
       Dim hwnd As IntPtr = AutoIt.AutoItX.WinGetHandle("[Class:TfrmMain]", "")
-      res = (hwnd <> CType(0, IntPtr))
+      res = (hwnd <> IntPtr.Zero)
     Catch ex As Exception
       clsError.ShowError(ex)
     End Try
