@@ -28,20 +28,20 @@ Public Class winAbout
       Dim dt As DateTime = (New FileInfo(Assembly.GetExecutingAssembly.Location)).LastWriteTime
 
       txtProgram.Text = My.Application.Info.ProductName
-      Dim CurrentVersion As String
+      Dim NewVersion As String
       Dim v As Version = My.Application.Info.Version
       txtVersion.Text = $"Version {v.Major}.{v.Minor}.{v.Build} {dt.ToShortDateString}"
       v = Nothing
       txtCopyright.Text = My.Application.Info.Copyright
       ' The network check runs on the UI thread during Loaded, so the window waits for it.
-      CurrentVersion = clsUpdate.CheckUpdate
+      NewVersion = clsUpdate.CheckUpdate
       ' Empty covers both up to date and check failed, so a failed check also shows the
       ' latest-version box.
-      If CurrentVersion = String.Empty Then
+      If NewVersion = String.Empty Then
         brdCurrent.Visibility = Windows.Visibility.Visible
       Else
         brdNewVersion.Visibility = Windows.Visibility.Visible
-        txtNewVer.Text = $"Version {CurrentVersion} is available."
+        txtNewVer.Text = $"Version {NewVersion} is available."
       End If
     Catch ex As Exception
       clsError.ShowError(ex)
